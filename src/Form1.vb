@@ -69,6 +69,7 @@ Public Class Form1
         Me.Refresh()
         ' UpdateDB first deletes every row in 拐点坐标表, so the table holds only this import's rows.
         If UpdateDB("拐点坐标表") = True Then
+            ComboBox1_Bind()
             MsgBox("DBF数据导入成功！")
         End If
         Exit Sub
@@ -209,8 +210,8 @@ L0:
     End Sub
     'ComboBox1数据绑定，选择碳层号
     Private Sub ComboBox1_Bind()
-        ' TC_dt, which Button2 loops over, is refilled only here: at startup and when manual mode
-        ' is chosen.
+        ' TC_dt, which Button2 loops over, is refilled here: at startup, after an import and when
+        ' manual mode is chosen.
         If cnn.State = 0 Then cnn.Open()
         Dim da2 As OleDbDataAdapter = New OleDbDataAdapter("SELECT distinct TC FROM [拐点坐标表]", cnn)
         TC_dt = New DataTable
@@ -410,10 +411,9 @@ L0:
         ' walked as edges, which relies on each ring repeating its first point at its end.
         For i = 0 To (gdzb_arr.Length / 3) - 2 '判断各边界
             W = 0
-            ' An edge counts when X1 lies strictly between its two X values or equals its start X.
-            ' Counting only the start vertex keeps a vertex shared by two edges from being counted
-            ' twice.
-            If X1 > gdzb_arr(i, 1) And X1 < gdzb_arr(i + 1, 1) Or X1 = gdzb_arr(i, 1) Or (X1 < gdzb_arr(i, 1) And X1 > gdzb_arr(i + 1, 1)) Then '三种情况 
+            ' An edge counts when X1 lies from its smaller X, included, up to its larger X, excluded.
+            ' A vertex shared by two edges is so counted once, a vertical edge never.
+            If X1 >= gdzb_arr(i, 1) And X1 < gdzb_arr(i + 1, 1) Or (X1 < gdzb_arr(i, 1) And X1 >= gdzb_arr(i + 1, 1)) Then '两种情况 
                 ' W is the Y where the vertical line x = X1 meets edge i→i+1, found by linear
                 ' interpolation. For example, edge (1000,500)-(1040,540) at X1 = 1020 gives W =
                 ' 520.
@@ -464,7 +464,7 @@ L0:
         n = 0
         For i = 0 To (gdzb_arr.Length / 3) - 2 '判断各边界
             W = 0
-            If Y1 > gdzb_arr(i, 2) And Y1 < gdzb_arr(i + 1, 2) Or Y1 = gdzb_arr(i, 2) Or (Y1 < gdzb_arr(i, 2) And Y1 > gdzb_arr(i + 1, 2)) Then '三种情况 
+            If Y1 >= gdzb_arr(i, 2) And Y1 < gdzb_arr(i + 1, 2) Or (Y1 < gdzb_arr(i, 2) And Y1 >= gdzb_arr(i + 1, 2)) Then '两种情况 
                 ' Mirror of point_in for the horizontal line y = Y1; W is the X where that line
                 ' meets the edge.
                 W = (Y1 - gdzb_arr(i, 2)) * (gdzb_arr(i + 1, 1) - gdzb_arr(i, 1)) / (gdzb_arr(i + 1, 2) - gdzb_arr(i, 2)) + gdzb_arr(i, 1) '求交点x坐标
@@ -749,7 +749,7 @@ L0:
             StartYFnum = Int(Rnd() * YFnum) + 1 '随机抽取一个起始号
             YFjg = Int(YFnum / JCYF_count)  '抽样间隔
 
-            RichTextBox1.Text &= vbCrLf & k & ".正在对碳层:" & ComboBox1.GetItemText(k) & "共" & (YFnum) & "个样方进行抽样..." '显示进度
+            RichTextBox1.Text &= vbCrLf & k & ".正在对碳层:" & k & "共" & (YFnum) & "个样方进行抽样..." '显示进度
             RichTextBox1.Text &= vbCrLf & "抽样起点：" & StartYFnum & "号,间隔:" & YFjg & "个，抽" & JCYF_count & "个样方。"
             RichTextBox1.Refresh()
             comm = New OleDbCommand() '重定义，否则只更新了第一个

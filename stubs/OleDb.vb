@@ -70,12 +70,13 @@ Namespace Global.System.Data.OleDb
             End Using
         End Sub
 
-        ' Jet's "add constraint … primary key (C)": SQLite adds no constraint to a table, so the
-        ' table is rebuilt with C as INTEGER PRIMARY KEY, which also numbers rows inserted without C.
-        Friend Sub AddPrimaryKey(table As String, key As String)
+        ' SQLite adds no constraint to a table, and a table made by a query types its Double columns
+        ' REAL, which Mono.Data.Sqlite reads as Single. So the table is made anew with DOUBLE, and
+        ' the key as INTEGER PRIMARY KEY, which also numbers rows inserted without it.
+        Friend Sub Rebuild(table As String, Optional key As String = "")
             Dim cols As New List(Of String)
             For Each r As DataRow In Query("pragma table_info([" & table & "])").Rows
-                cols.Add("[" & r("name") & "] " & If(r("name").ToString.Equals(key, StringComparison.OrdinalIgnoreCase), "INTEGER PRIMARY KEY", r("type")))
+                cols.Add("[" & r("name") & "] " & If(r("name").ToString.Equals(key, StringComparison.OrdinalIgnoreCase), "INTEGER PRIMARY KEY", r("type").ToString.Replace("REAL", "DOUBLE")))
             Next
             Run("create table [" & table & "_pk] (" & String.Join(",", cols) & ")")
             Run("insert into [" & table & "_pk] select * from [" & table & "]")
@@ -184,6 +185,7 @@ Namespace Global.System.Data.OleDb
             m = Regex.Match(sql, "^select\s+(.+?)\s+into\s+(\[.+?\])\s+from\s+(.+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             If m.Success Then
                 Connection.Run("create table " & m.Groups(2).Value & " as select " & m.Groups(1).Value & " from " & m.Groups(3).Value)
+                Connection.Rebuild(m.Groups(2).Value.Trim("["c, "]"c))
                 Return 0
             End If
             m = Regex.Match(sql, "^alter\s+table\s+\[?([^\]\s]+)\]?\s+(add|drop\s+column)\s+(.+?)$", RegexOptions.IgnoreCase)
@@ -195,7 +197,7 @@ Namespace Global.System.Data.OleDb
                     Connection.Run("alter table [" & table & "] add column " & identity.Groups(1).Value & " integer")
                     Connection.Run("update [" & table & "] set " & identity.Groups(1).Value & " = rowid")
                 ElseIf key.Success Then
-                    Connection.AddPrimaryKey(table, key.Groups(1).Value)
+                    Connection.Rebuild(table, key.Groups(1).Value)
                 Else
                     For Each column In m.Groups(3).Value.Split(","c)
                         Connection.Run("alter table [" & table & "] " & If(m.Groups(2).Value.ToLower = "add", "add column ", "drop column ") & column)
