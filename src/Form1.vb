@@ -56,11 +56,11 @@ Public Class Form1
             .ShowDialog()                   '//显示对话框
         End With
         DBFFileName = Myopen.SafeFileName                               '//取出要打开文件的文件名，如DZ2010038.dbf
+        If DBFFileName = "" Then Exit Sub   '//单击“取消”
         ' Jet's dBASE driver takes the folder as the database and the file name as the table,
         ' hence the split into path and file name.
         DBFFilePath = Myopen.FileName.Replace(Myopen.SafeFileName, "") '//取出要打开文件的路径名，如C:\X2000UKSD\CSV\
 
-        If DBFFileName = "" Then Exit Sub   '//单击“取消”
         On Error GoTo L0                  '//错误处理
         ' OpenDBF shows and swallows its own errors, so the handler here never sees them. DBFdt is
         ' replaced only after the connection has opened.
