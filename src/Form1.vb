@@ -62,8 +62,8 @@ Public Class Form1
         DBFFilePath = Myopen.FileName.Replace(Myopen.SafeFileName, "") '//取出要打开文件的路径名，如C:\X2000UKSD\CSV\
 
         On Error GoTo L0                  '//错误处理
-        ' OpenDBF shows and swallows its own errors, so the handler here never sees them. DBFdt is
-        ' replaced only after the connection has opened.
+        ' OpenDBF passes its errors on to the handler here, so a file that can't be read leaves
+        ' 拐点坐标表 as it was.
         OpenDBF()                           '//打开文件过程
         RichTextBox1.Text = "正在导入DBF数据，请耐心等待......"
         Me.Refresh()
@@ -90,7 +90,7 @@ L0:
             DBFdt = New DataTable(DBFFileName)                          '//新建内存数据集表，名称为DBF文件名称如DZ2010038.dbf
             da.Fill(DBFdt)                 '//将选择的数据字段存放到内存数据集表中
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw
         Finally
             cnn1.Close()                    '//关闭连接
         End Try

@@ -61,7 +61,8 @@ Public Class JobTests
         End Using
         Answer = file
         Click(f, "Button1_Click")
-        Assert.Equal("No value given for one or more required parameters.", Messages.First)
+        Assert.Equal("nox.dbf不能导入！" & vbCrLf & "错误：No value given for one or more required parameters.", Messages.Single)
+        Assert.Equal(Strata.Length, Query("select * from 拐点坐标表").Rows.Count)
     End Sub
 
     <Fact>
