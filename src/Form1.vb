@@ -501,9 +501,9 @@ L0:
     Private Function TC_yfcbh(ByVal tablename As String) As Boolean
         '更新样方总体表的样地编号
         If cnn.State = 0 Then cnn.Open()
-        ' Stratum numbers are taken as 1 to the count of distinct TC values, so a TC outside that
-        ' range is not renumbered.
-        For i As Integer = 1 To ComboBox1.Items.Count
+        ' Each stratum of TC_dt is renumbered, whatever its number.
+        For Each tcrow As DataRow In TC_dt.Rows
+            Dim i As Integer = tcrow.Item(0)
             ' Plots are numbered 1..n by X ascending, then Y descending. For example, (1020,500),
             ' (1020,480), (1040,520) become 1, 2, 3. The draw and the neighbour search both rely
             ' on these numbers being gapless within a stratum.
@@ -735,9 +735,10 @@ L0:
         comm.CommandType = CommandType.Text
         comm.Connection = cnn
         comm.ExecuteNonQuery()
-        ' Strata are assumed to be numbered 1..ComboBox1.Items.Count, as in TC_yfcbh.
+        ' k counts the strata; TC1 is the number of the k-th stratum in TC_dt.
         For k As Integer = 1 To ComboBox1.Items.Count
-            da = New OleDbDataAdapter("SELECT XH,TC,TBH,YFBH,X,Y,IFCQ FROM [样方总体表new] where TC=" & k & " order by TC,YFBH", cnn)
+            Dim TC1 As Integer = TC_dt.Rows(k - 1).Item(0)
+            da = New OleDbDataAdapter("SELECT XH,TC,TBH,YFBH,X,Y,IFCQ FROM [样方总体表new] where TC=" & TC1 & " order by TC,YFBH", cnn)
             dt = New DataTable   '创建表对象
             da.Fill(dt)
             YFnum = dt.Rows.Count
@@ -749,7 +750,7 @@ L0:
             StartYFnum = Int(Rnd() * YFnum) + 1 '随机抽取一个起始号
             YFjg = Int(YFnum / JCYF_count)  '抽样间隔
 
-            RichTextBox1.Text &= vbCrLf & k & ".正在对碳层:" & k & "共" & (YFnum) & "个样方进行抽样..." '显示进度
+            RichTextBox1.Text &= vbCrLf & k & ".正在对碳层:" & TC1 & "共" & (YFnum) & "个样方进行抽样..." '显示进度
             RichTextBox1.Text &= vbCrLf & "抽样起点：" & StartYFnum & "号,间隔:" & YFjg & "个，抽" & JCYF_count & "个样方。"
             RichTextBox1.Refresh()
             comm = New OleDbCommand() '重定义，否则只更新了第一个
@@ -757,7 +758,7 @@ L0:
             For i = 0 To JCYF_count - 1 '更新抽中值
                 Dim j As Long = StartYFnum + i * YFjg
                 If j > YFnum Then j = j - YFnum
-                Dim CYZCB As String = "UPDATE [样方总体表new] set IFCQ=1,CQXH=" & i + 1 & " where TC= " & k & " and YFBH=" & j
+                Dim CYZCB As String = "UPDATE [样方总体表new] set IFCQ=1,CQXH=" & i + 1 & " where TC= " & TC1 & " and YFBH=" & j
                 comm = New OleDbCommand((CYZCB), cnn)
                 comm.ExecuteNonQuery()
                 RichTextBox1.Text &= j & ","

@@ -79,6 +79,10 @@ Public Class JobTests
         Assert.Equal(Enumerable.Range(1, 158), t.Select("", "XH").Select(Function(r) CInt(r("XH"))))
         Assert.Empty(t.Select("TBH = 1 and TC = 1 and (x <= 0 or x >= 200 or y <= 0 or y >= 200 or (x >= 60 and x <= 130 and y >= 60 and y <= 140 and abs(y - 100) + abs(x - 100) * 40 / IIF(x < 100, 40, 30) <= 40))"))
         Assert.Equal({20, 40, 60, 80, 120, 140, 160, 180}, t.Select("TC = 1 and x = 60", "y").Select(Function(r) CInt(r("y"))))
+
+        f = Start(Ring(3, 1, 1, 0, 0, 0, 100, 100, 100, 100, 0))
+        Click(f, "Button2_Click")
+        Assert.Equal({"20,80", "20,60", "20,40"}, Query("select X - " & X0 & ", Y - " & Y0 & " from 样方总体表new where YFBH <= 3 order by YFBH").Rows.Cast(Of DataRow).Select(Function(r) String.Join(",", r.ItemArray)))
     End Sub
 
     <Fact>
@@ -121,6 +125,9 @@ Public Class JobTests
         Ctl(Of TextBox)(f, "TextBox2").Text = "1"
         Click(f, "Button3_Click")
         Assert.Equal(6, Query("select * from 抽取样方表").Rows.Count)
+
+        f = Start(Ring(3, 1, 1, 0, 0, 0, 100, 100, 100, 100, 0))
+        Assert.Equal(Int(13.14) + 1, Draw(f).Select("TC = 3").Length)
     End Sub
 
     <Fact>
