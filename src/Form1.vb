@@ -316,6 +316,7 @@ L0:
             listView1_EndX = reader.GetValue(reader.GetOrdinal("MaxX"))
             listView1_StartY = reader.GetValue(reader.GetOrdinal("MinY"))
             listView1_EndY = reader.GetValue(reader.GetOrdinal("MaxY"))
+            reader.Close()
             'Get查询拐点表的语句
             cmdTextC = "select GDXH,X,Y From [拐点坐标表] where TC=" & TC & " and TBH=" & TBH & " order by GDXH"
             comm = New OleDbCommand(cmdTextC, cnn)
@@ -1079,6 +1080,7 @@ L0:
                     End If
                 End If
             End While
+            reader1.Close()
         Catch ex As Exception
             MsgBox("抽取样方计算拐点坐标时，" & ex.Message)
         Finally
@@ -1190,7 +1192,7 @@ L0:
             i2 = Ba(3) * i0 ^ 3 + Ba(5) * i0 ^ 5
             Li = (y1 - i2) / B1
 
-            If Bf - Bf0 <= 0.0000000001 And Li - i0 <= 0.0000000001 Then Exit Do
+            If Abs(Bf - Bf0) <= 0.0000000001 And Abs(Li - i0) <= 0.0000000001 Then Exit Do
             Bf0 = Bf
             i0 = Li
         Loop
@@ -1488,13 +1490,14 @@ L0:
 #End Region
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click '导出结果
-        ExporToExcel()
-        RichTextBox1.Text &= vbCrLf & "成果数据导出EXCEL成功!!"
+        If ExporToExcel() = True Then
+            RichTextBox1.Text &= vbCrLf & "成果数据导出EXCEL成功!!"
+        End If
 
     End Sub
 
     '结果导出
-    Public Sub ExporToExcel()
+    Public Function ExporToExcel() As Boolean
         Dim saveDialog As New SaveFileDialog()
         Try
             Dim myPro As Process
@@ -1543,6 +1546,7 @@ L0:
                 comm = New OleDbCommand("Select * INTO [EXCEL 8.0;DATABASE=" & saveDialog.FileName & "].[调整样方四角坐标表] FROM [调整样方四角表] ")
                 comm.Connection = cnn
                 comm.ExecuteNonQuery()
+                Return True
 
 
             End If
@@ -1552,7 +1556,8 @@ L0:
         Finally
             cnn.Close()
         End Try
-    End Sub
+        Return False
+    End Function
 
     Private Sub Button6_Click(sender As Object, e As EventArgs)
         UpdateDB_new1("拐点坐标表")
