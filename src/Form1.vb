@@ -89,8 +89,6 @@ L0:
             da = New OleDbDataAdapter(Cmd5)
             DBFdt = New DataTable(DBFFileName)                          '//新建内存数据集表，名称为DBF文件名称如DZ2010038.dbf
             da.Fill(DBFdt)                 '//将选择的数据字段存放到内存数据集表中
-        Catch ex As Exception
-            Throw
         Finally
             cnn1.Close()                    '//关闭连接
         End Try
