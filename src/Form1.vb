@@ -658,7 +658,7 @@ L0:
         ' Only this stratum's marks are reset, so draws already made for other strata stay in
         ' place.
         Dim newTCshu As String = "UPDATE [样方总体表new] set IFCQ=0  where TC= " & TC & ""
-        comm = New OleDbCommand((newTCshu), cnn)
+        comm = New OleDbCommand(newTCshu, cnn)
         comm.ExecuteNonQuery()
 
         comm = New OleDbCommand()
@@ -689,7 +689,7 @@ L0:
             ' than exist, the interval is 0 and every draw hits the start plot.
             If j > YFnum Then j = j - YFnum
             Dim CYZCB As String = "UPDATE [样方总体表new] set IFCQ=1,CQXH=" & i + 1 & " where TC= " & TC & " and YFBH=" & j
-            comm = New OleDbCommand((CYZCB), cnn)
+            comm = New OleDbCommand(CYZCB, cnn)
             comm.ExecuteNonQuery()
             RichTextBox1.Text &= j & ","
             RichTextBox1.Refresh()
@@ -758,7 +758,7 @@ L0:
                 Dim j As Long = StartYFnum + i * YFjg
                 If j > YFnum Then j = j - YFnum
                 Dim CYZCB As String = "UPDATE [样方总体表new] set IFCQ=1,CQXH=" & i + 1 & " where TC= " & TC1 & " and YFBH=" & j
-                comm = New OleDbCommand((CYZCB), cnn)
+                comm = New OleDbCommand(CYZCB, cnn)
                 comm.ExecuteNonQuery()
                 RichTextBox1.Text &= j & ","
                 RichTextBox1.Refresh()
@@ -845,7 +845,7 @@ L0:
                         RichTextBox1.Text &= vbCrLf & myYFBH & "号样方中心点坐标从" & rowfxb("X") & "," & rowfxb("Y") & "调整为" & Jc_X & "," & Jc_Y
                         RichTextBox1.Refresh()
                         tfcond = "UPDATE [" & ObjTableName & "] set X=" & Jc_X & ",Y=" & Jc_Y & " where TC= " & myTC & " and TBH=" & myTBH & " and YFBH=" & myYFBH
-                        comm = New OleDbCommand((tfcond), cnn)
+                        comm = New OleDbCommand(tfcond, cnn)
                         comm.ExecuteNonQuery()
                     Else
                         Dim YFMin, YFMin1 As Long
@@ -886,7 +886,7 @@ L0:
                                         ' YFBH, so the row is still found while its TBH and YFBH
                                         ' are replaced with the neighbour's.
                                         tfcond = "UPDATE [" & ObjTableName & "] set X=" & Jc_X & ",Y=" & Jc_Y & ",TBH=" & ZT_YFBH(3) & ",YFBH=" & YFMin & " where TC= " & myTC & " and TBH=" & myTBH & " and YFBH=" & myYFBH
-                                        comm = New OleDbCommand((tfcond), cnn)
+                                        comm = New OleDbCommand(tfcond, cnn)
                                         comm.ExecuteNonQuery()
                                         yzt_Tz = True
                                         Exit For
@@ -895,7 +895,7 @@ L0:
                                     RichTextBox1.Text &= vbCrLf & YFMin & "号样方中心点坐标" & ZT_YFBH(0) & "," & ZT_YFBH(1) & "，坐标无需调整。"
                                     RichTextBox1.Refresh()
                                     tfcond = "UPDATE [" & ObjTableName & "] set X=" & ZT_YFBH(0) & ",Y=" & ZT_YFBH(1) & ",TBH=" & ZT_YFBH(3) & ",YFBH=" & YFMin & " where TC= " & myTC & " and TBH=" & myTBH & " and YFBH=" & myYFBH
-                                    comm = New OleDbCommand((tfcond), cnn)
+                                    comm = New OleDbCommand(tfcond, cnn)
                                     comm.ExecuteNonQuery()
                                     yzt_Tz = True
                                     Exit For
@@ -920,7 +920,7 @@ L0:
                                         RichTextBox1.Text &= vbCrLf & YFMin1 & "号样方中心点坐标从" & ZT_YFBH(0) & "," & ZT_YFBH(1) & "调整为" & Jc_X & "," & Jc_Y
                                         RichTextBox1.Refresh()
                                         tfcond = "UPDATE [" & ObjTableName & "] set X=" & Jc_X & ",Y=" & Jc_Y & ",TBH=" & TBHMin & ",YFBH=" & YFMin1 & " where TC= " & myTC & " and TBH=" & myTBH & " and YFBH=" & myYFBH
-                                        comm = New OleDbCommand((tfcond), cnn)
+                                        comm = New OleDbCommand(tfcond, cnn)
                                         comm.ExecuteNonQuery()
                                         yzt_Tz = True
                                         Exit For
@@ -929,7 +929,7 @@ L0:
                                     RichTextBox1.Text &= vbCrLf & YFMin1 & "号样方中心点坐标" & ZT_YFBH(0) & "," & ZT_YFBH(1) & "，坐标无需调整。"
                                     RichTextBox1.Refresh()
                                     tfcond = "UPDATE [" & ObjTableName & "] set X=" & ZT_YFBH(0) & ",Y=" & ZT_YFBH(1) & ",TBH=" & TBHMin & ",YFBH=" & YFMin1 & " where TC= " & myTC & " and TBH=" & myTBH & " and YFBH=" & myYFBH
-                                    comm = New OleDbCommand((tfcond), cnn)
+                                    comm = New OleDbCommand(tfcond, cnn)
                                     comm.ExecuteNonQuery()
                                     yzt_Tz = True
                                     Exit For
@@ -1047,7 +1047,7 @@ L0:
             If cnn.State = 0 Then cnn.Open()
             strsql_gdzb1 = "select count(1) from [拐点坐标表] where TC=" & TC1 & " and TBH=" & TBH1
             comm1 = New OleDbCommand(strsql_gdzb1, cnn)
-            ReDim gdzb_arr((comm1.ExecuteScalar) - 1, 2)
+            ReDim gdzb_arr(comm1.ExecuteScalar - 1, 2)
             ReDim PBD_XH(30)
             cas1 = 0
             comm2 = New OleDbCommand
@@ -1289,7 +1289,7 @@ L0:
                     Case 48 To 57
                         reZP = System.Text.RegularExpressions.Regex.Match(onelistArray(2), "^\d{1,3}$")
                         If reZP.Success Then
-                            IR0row = Val((onelistArray(2)))
+                            IR0row = Val(onelistArray(2))
                             ' A plain number is a 12 × 12 split; for example, 55 gives row 5,
                             ' column 7.
                             row_index2 = (IR0row - 1) \ 12 + 1
@@ -1396,11 +1396,11 @@ L0:
                 '引用字段计算经纬度 
                 gszbfs(Y1, X1)
                 strsql = "UPDATE [" & ObjTableName & "] set B=" & B & ",L=" & L & " where TC= " & TC1 & " and TBH=" & TBH1 & " and YFBH=" & YFBH1
-                comm = New OleDbCommand((strsql), cnn)
+                comm = New OleDbCommand(strsql, cnn)
                 comm.ExecuteNonQuery()
                 tftonew = get_tfh(B, L)
                 strsql = "UPDATE [" & ObjTableName & "] set TFHold='" & tftonew & "',TFHnew='" & tfholdtonew(tftonew) & "' where TC= " & TC1 & " and TBH=" & TBH1 & " and YFBH=" & YFBH1
-                comm = New OleDbCommand((strsql), cnn)
+                comm = New OleDbCommand(strsql, cnn)
                 comm.ExecuteNonQuery()
             Next
             RichTextBox1.Text &= vbCrLf & ObjTableName & "经纬度坐标数据生成！"
