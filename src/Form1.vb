@@ -96,7 +96,7 @@ L0:
 
     '更新数据库(适合支持SQL标准的数据库)
     Private Function UpdateDB_new(ByVal tablename As String) As Boolean
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         Try
             Dim comm6 As New OleDbCommand()
             comm6.CommandText = "delete  from " & tablename '"拐点坐标表"
@@ -133,7 +133,7 @@ L0:
         Return True
     End Function
     Private Function UpdateDB_new1(ByVal tablename As String) As Boolean
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         Try
             Dim comm6 As New OleDbCommand()
             comm6.CommandText = "delete  from " & tablename '"拐点坐标表"
@@ -155,7 +155,7 @@ L0:
         Return True
     End Function
     Private Function UpdateDB(ByVal tablename As String) As Boolean '更新数据库(适合不支持SQL标准的数据库如FOXPRO)
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         '先删除原数据
         Try
             Dim comm6 As New OleDbCommand()
@@ -210,7 +210,7 @@ L0:
     Private Sub ComboBox1_Bind()
         ' TC_dt, which Button2 loops over, is refilled here: at startup, after an import and when
         ' manual mode is chosen.
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         Dim da2 As OleDbDataAdapter = New OleDbDataAdapter("SELECT distinct TC FROM [拐点坐标表]", cnn)
         TC_dt = New DataTable
         da2.Fill(TC_dt)
@@ -260,7 +260,7 @@ L0:
     End Sub
     '按碳层获取图斑
     Private Function TBH_ar(ByVal TC1 As Integer) As Integer
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         Dim da2 As OleDbDataAdapter = New OleDbDataAdapter("SELECT distinct TBH FROM [拐点坐标表] where TC=" & TC1, cnn)
         TBH_dt = New DataTable
         da2.Fill(TBH_dt)
@@ -270,7 +270,7 @@ L0:
     '按图斑获取拐点坐标
     Private Function GDZB_ar(ByVal TC1 As Integer, ByVal TBH1 As Integer) As Integer
         '获取拐点表取个数
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         Dim da2 As OleDbDataAdapter = New OleDbDataAdapter("SELECT distinct GDXH FROM [拐点坐标表] where TC=" & TC1 & " AND TBH=" & TBH1, cnn)
         dt = New DataTable
         da2.Fill(dt)
@@ -298,7 +298,7 @@ L0:
         ' in the Catch below.
         ReDim PBD_XH(30)
         Try
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
 
             Dim comm As OleDbCommand
             Dim comm9 As New OleDbCommand()
@@ -499,7 +499,7 @@ L0:
     '更新样方总体表的样地编号
     Private Function TC_yfcbh(ByVal tablename As String) As Boolean
         '更新样方总体表的样地编号
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         ' Each stratum of TC_dt is renumbered, whatever its number.
         For Each tcrow As DataRow In TC_dt.Rows
             Dim i As Integer = tcrow.Item(0)
@@ -536,7 +536,7 @@ L0:
     Private Function updateYFmdb(ByVal tablename As String, ByVal sourcefilename As String, ByVal StrSql_field As String, ByVal StrSql_condition As String) As Boolean
         '注：所有表均应转为mdb数据库类型，shp不能使用
         Try
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
             RichTextBox1.Text &= vbCrLf & "正在将样方中心点数据导入到新表中..."
             '建立链接，删除之前生成的表   
             Dim comm As New OleDbCommand
@@ -578,7 +578,7 @@ L0:
     End Function
     '清空表内容
     Private Function ClearDB(ByVal tablename As String) As Boolean
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         Try
             Dim comm As New OleDbCommand()
             comm.CommandText = "delete  from " & tablename
@@ -612,7 +612,7 @@ L0:
     '实现更新数据库
     Public Function UpdateDB1(ByVal dt As DataTable, fxtable1 As String) As Boolean
         Try
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
             Dim comm9 As New OleDbCommand()
             comm9.CommandText = "SELECT * FROM [样方总体表] order by X,Y DESC"
             comm9.CommandType = CommandType.Text
@@ -648,7 +648,7 @@ L0:
         RichTextBox1.Text &= vbCrLf & "抽取样方表生成成功!!"
     End Sub
     Private Function TC_CY(ByVal TC As Integer, ByVal JCYF_count As Integer) As Boolean '按碳层抽样
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         Dim StartYFnum, YFjg As Long
         Dim dt As New DataTable
         Dim da As OleDbDataAdapter = New OleDbDataAdapter("SELECT * FROM [样方总体表new] where TC=" & TC, cnn)
@@ -699,7 +699,7 @@ L0:
 
     '多碳层抽样
     Private Function AutoTC_CY(ByVal tablename As String) As Boolean
-        If cnn.State = 0 Then cnn.Open()
+        If cnn.State = ConnectionState.Closed Then cnn.Open()
         Dim comm As New OleDbCommand()
         Dim da As OleDbDataAdapter
         Dim YFZshu As Long
@@ -799,7 +799,7 @@ L0:
     Private Function TC_yfTZ(ByVal ObjTableName As String, ByVal SourceTableName As String) As Boolean '调整抽取样方位置
         Dim X1, Y1 As Double
         Try
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
             RichTextBox1.Text = "正在调整样方..."
             RichTextBox1.Refresh()
 
@@ -1011,7 +1011,7 @@ L0:
         Dim comm1 As OleDbCommand
         Dim reader1 As OleDbDataReader
         Try
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
             strsql1 = "select TC,TBH,YFBH,X,Y From [样方总体表new] where YFBH=" & YFBH1 & " and TC=" & TC
             comm1 = New OleDbCommand(strsql1, cnn)
             reader1 = comm1.ExecuteReader()
@@ -1044,7 +1044,7 @@ L0:
         Dim XHB As Double
         Dim k, j As Integer
         Try
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
             strsql_gdzb1 = "select count(1) from [拐点坐标表] where TC=" & TC1 & " and TBH=" & TBH1
             comm1 = New OleDbCommand(strsql_gdzb1, cnn)
             ReDim gdzb_arr(comm1.ExecuteScalar - 1, 2)
@@ -1195,8 +1195,8 @@ L0:
             i0 = Li
         Loop
         ' Bf and Li are in radians; B and L come out in decimal degrees.
-        B = Bf * 180 / 3.141592653589793
-        L = Lo + Li * 180 / 3.141592653589793
+        B = Bf * 180 / PI
+        L = Lo + Li * 180 / PI
     End Sub
 
     Private Function get_tfh(y As Double, x As Double) As String
@@ -1363,7 +1363,7 @@ L0:
         Dim row1 As DataRow
         Dim tftonew As String
         Try
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
 
             da3 = New OleDbDataAdapter("SELECT * FROM [" & ObjTableName & "] ", cnn)
             dt3 = New DataTable   '创建表对象
@@ -1416,7 +1416,7 @@ L0:
     '生成样方四角坐标的函数
     Private Function YF_Get_SJZBTable(ByVal ObjTableName As String, ByVal SourceTableName As String) As Boolean
         Try
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
             '建立链接，删除之前生成的表   
             Dim comm As New OleDbCommand
             Dim tb As DataTable = cnn.GetOleDbSchemaTable _
@@ -1504,7 +1504,7 @@ L0:
             For Each myPro In Process.GetProcesses()
                 If myPro.ProcessName = "EXCEL" Then myPro.Kill()
             Next
-            If cnn.State = 0 Then cnn.Open()
+            If cnn.State = ConnectionState.Closed Then cnn.Open()
 
             '用SaveFileDialog方法实现
             saveDialog.Filter = "EXCEL Files (*.xls)|*.xls"
