@@ -283,7 +283,7 @@ L0:
     '计算抽样总体
     Private Sub gdzb_add(ByVal TC As Integer, ByVal TBH As Integer)
         Dim reader As OleDbDataReader
-        Dim cas1 As String = 0
+        Dim cas1 As Integer = 0
         Dim i, k As Integer
         Dim XHB As Double
         Dim YHB As Double
@@ -301,7 +301,6 @@ L0:
             If cnn.State = ConnectionState.Closed Then cnn.Open()
 
             Dim comm As OleDbCommand
-            Dim comm9 As New OleDbCommand()
 
             Dim strCommC, cmdTextC As String
             'Get四至数
@@ -511,7 +510,6 @@ L0:
             da2.Fill(dt2)
             Dim n As Long = dt2.Rows.Count
             RichTextBox1.Text &= vbCrLf & "正在对碳层：" & i & " 共" & n & " 个样方进行重新编号..."
-            Dim comm5 As New OleDbCommand()
             Dim rc As Long = 0
             Dim rowContent As DataRow
             For Each rowContent In dt2.Rows
@@ -650,7 +648,6 @@ L0:
     Private Function TC_CY(ByVal TC As Integer, ByVal JCYF_count As Integer) As Boolean '按碳层抽样
         If cnn.State = ConnectionState.Closed Then cnn.Open()
         Dim StartYFnum, YFjg As Long
-        Dim dt As New DataTable
         Dim da As OleDbDataAdapter = New OleDbDataAdapter("SELECT * FROM [样方总体表new] where TC=" & TC, cnn)
         Dim dt2 As New DataTable
         da.Fill(dt2)
@@ -828,7 +825,6 @@ L0:
             Dim dt1 As New DataTable
             da1.Fill(dt1)
             Dim rowfxb As DataRow
-            Dim n1 = dt1.Rows.Count
             For Each rowfxb In dt1.Rows
                 myTC = rowfxb("TC")
                 myTBH = rowfxb("TBH")
@@ -1038,8 +1034,8 @@ L0:
     Private Sub get_TB_gdzb(ByVal TC1 As Long, ByVal TBH1 As Long)
         Dim strsql_gdzb1, strCommG As String
         Dim reader1 As OleDbDataReader
-        Dim comm1, comm2 As OleDbCommand
-        Dim cas1 As String
+        Dim comm1 As OleDbCommand
+        Dim cas1 As Integer
         Dim YHB As Double
         Dim XHB As Double
         Dim k, j As Integer
@@ -1050,7 +1046,6 @@ L0:
             ReDim gdzb_arr(comm1.ExecuteScalar - 1, 2)
             ReDim PBD_XH(30)
             cas1 = 0
-            comm2 = New OleDbCommand
             'Get查询拐点表的语句
             strCommG = "select GDXH,X,Y From [拐点坐标表] where TC=" & TC1 & " and TBH=" & TBH1 & " order by GDXH"
             comm1 = New OleDbCommand(strCommG, cnn)
@@ -1210,7 +1205,7 @@ L0:
         ' 117.2 give H-50.
         row_NO = Int(y / row_width) + 1
         col_NO = Int(x / col_width_B) + 31
-        tfh = Chr(64 + Val(row_NO)).ToString.Trim & "-" & col_NO.ToString.Trim
+        tfh = Chr(64 + row_NO).ToString.Trim & "-" & col_NO.ToString.Trim
         ' The remainders become minutes: 150' and 192' in the example.
         y = (y Mod row_width) * 60
         x = (x Mod col_width_B) * 60
@@ -1240,7 +1235,7 @@ L0:
         ' The output joins the first two parts, a split letter, and three-digit row and column
         ' indexes. Parts that match no known pattern return an empty string. For example,
         ' H-50-55-(28) becomes H50G036052.
-        old_number = old_number.ToString.ToUpper.Trim.Replace(" ", "")
+        old_number = old_number.ToUpper.Trim.Replace(" ", "")
         Dim onelistArray() As String '图幅拆分成数组
         Dim IR0row As Integer
         Dim zhh_B As String
@@ -1267,7 +1262,7 @@ L0:
             Case 2 '处理图幅号开始
                 Return onelistArray(0) & onelistArray(1)
             Case 3
-                TFHxh_B = Asc(onelistArray(2).ToString.Substring(0, 1))
+                TFHxh_B = Asc(onelistArray(2).Substring(0, 1))
                 Select Case TFHxh_B
                     ' A–D is a 2 × 2 split with A and B on row 1, so C gives row 2, column 1.
                     Case 65 To 68
