@@ -194,10 +194,10 @@ Public Class JobTests
         Click(f, "Button4_Click")
         Dim xls = Path.Combine(Path.GetTempPath(), "碳汇项目抽样结果.xls")
         File.Delete(xls)
-        f.ExporToExcel()
+        Assert.False(f.ExporToExcel())
         Assert.False(File.Exists(xls))
         Answer = xls
-        f.ExporToExcel()
+        Assert.True(f.ExporToExcel())
         Dim book As HSSFWorkbook
         Using s = File.OpenRead(xls)
             book = New HSSFWorkbook(s)
